@@ -142,8 +142,8 @@ Public Class Inicio
         Dim dir As New DirectoryInfo(Arquivo)
         Permissoes = New DirectorySecurity()
 
-        Permissoes = dir.GetAccessControl
         Try
+            Permissoes = dir.GetAccessControl
 
             Permissoes.AddAccessRule(New FileSystemAccessRule(pt, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit _
             Or InheritanceFlags.ObjectInherit, PropagationFlags.None, AccessControlType.Allow))
@@ -197,7 +197,7 @@ Public Class Inicio
 
     End Sub
     Public Sub pegaspool()
-        spooler = IO.Path.GetPathRoot(Environment.SystemDirectory) & "Windows\system32\spool\PRINTERS"
+        spooler = IO.Path.GetPathRoot(Environment.SystemDirectory & IO.Path.DirectorySeparatorChar) & "Windows\system32\spool\PRINTERS"
         Try
             Dim chave As RegistryKey
             chave = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers", False)

@@ -23,6 +23,7 @@ Public Class Inicio
         TransparencyKey = Color.Gray
         BackColor = Color.Gray
         ContextMenuStrip1.Items.Add("Versão Atual: " & My.Application.Info.Version.ToString)
+        lerproxy()
         inicia()
     End Sub
     Public Sub SessionSwitch(sender As Object, e As SessionSwitchEventArgs) 'define o que fazer quando o computador fica ocioso

@@ -44,8 +44,13 @@ Partial Module funcoes
             logerro("CarregaCLI", "Erro ao carregar clientes: " & ex.Message)
         End Try
     End Sub
+    Sub logclientes(ByVal valor As String) 'um cliente por linha, lido pelo formcli
+        Dim sw As StreamWriter = New StreamWriter(diratual() & "clientes.txt", False)
+        sw.Write(valor)
+        sw.Close()
+    End Sub
     Public Function diratual() As String
-        Return AppDomain.CurrentDomain.BaseDirectory()
+        Return AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
     End Function
     Public Sub logerro(ByVal titulo As String, ByVal msg As String)
         Dim filname As String = "" & Date.Now.Day & "-" & Date.Now.Month & "-" & Date.Now.Year & ".txt"

@@ -78,7 +78,7 @@ Public Class OBMENOUpdateMonitor
 		arquivoerro.Close()
 	End Sub
 	Function diratual() As String
-		Return AppDomain.CurrentDomain.BaseDirectory
+		Return AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
 	End Function
 	Function paraservico() As Boolean
 		Try
@@ -118,8 +118,8 @@ Public Class OBMENOUpdateMonitor
 		grupoeng = "Everyone"
 		Dim DirInfo As New DirectoryInfo(dir)
 		Dim dSecurity As New DirectorySecurity()
-		dSecurity = DirInfo.GetAccessControl()
 		Try
+			dSecurity = DirInfo.GetAccessControl()
 			dSecurity.AddAccessRule(New FileSystemAccessRule(grupo, FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.None, AccessControlType.Allow))
 			DirInfo.SetAccessControl(dSecurity)
 		Catch ex As Exception
