@@ -4,8 +4,8 @@
 cd "$(dirname "$0")/.." || exit 2
 export MONO_IOMAP=all LANG=C.UTF-8
 dotnet build tests/Testes.vbproj -v q -nologo || exit 1
-runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-xvfb-run -a mono "$runner" tests/bin/Testes.dll -parallel none -xml tests/bin/resultado.xml "$@"
+rm -f tests/bin/resultado.xml
+xvfb-run -a mono tests/bin/xunit.console.exe tests/bin/Testes.dll -noappdomain -parallel none -xml tests/bin/resultado.xml "$@"
 code=$?
 total=$(grep -o '<assembly [^>]*' tests/bin/resultado.xml | grep -o ' total="[0-9]*"' | grep -o '[0-9]*')
 failed=$(grep -o '<assembly [^>]*' tests/bin/resultado.xml | grep -o ' failed="[0-9]*"' | grep -o '[0-9]*')
