@@ -50,7 +50,7 @@ Partial Module funcoes
         sw.Close()
     End Sub
     Public Function diratual() As String
-        Return AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+        Return AppDomain.CurrentDomain.BaseDirectory()
     End Function
     Public Sub logerro(ByVal titulo As String, ByVal msg As String)
         Dim filname As String = "" & Date.Now.Day & "-" & Date.Now.Month & "-" & Date.Now.Year & ".txt"

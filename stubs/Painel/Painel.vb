@@ -50,6 +50,7 @@ Public Class Servidor
         Using cliente = CType(conexao, TcpClient), fluxo = cliente.GetStream()
             Dim leitor As New StreamReader(fluxo, Encoding.ASCII)
             Dim pedido = leitor.ReadLine()
+            Console.WriteLine(pedido)
             Do While leitor.ReadLine() <> ""
             Loop
             Dim corpo As Byte() = Nothing
