@@ -5,15 +5,10 @@ Imports MimeTec
 ' 002: the tray app's forms, through their default instances as the program uses them (under Xvfb).
 Public Class MimeTecTestes
     Inherits Ambiente
+    Implements IDisposable
     ReadOnly Forms As MimeTec.My.MyProject.MyForms = MimeTec.My.MyProject.Forms
 
     Sub New()
-        For Each form In Application.OpenForms.Cast(Of Form).ToArray()
-            form.Dispose()
-        Next
-        Forms.Inicio = Nothing
-        Forms.formcli = Nothing
-        Forms.licenca = Nothing
         funcoes.sissenha = False
         funcoes.siscota = False
         funcoes.tipocliente = False
@@ -22,6 +17,12 @@ Public Class MimeTecTestes
         funcoes.nomecliente = "ESCOLA"
         funcoes.impressorasmonitor = "HP1"
         Directory.CreateDirectory(Pasta & "spool/HP1")
+    End Sub
+
+    Sub Dispose() Implements IDisposable.Dispose
+        Forms.Inicio = Nothing
+        Forms.formcli = Nothing
+        Forms.licenca = Nothing
     End Sub
 
     <Fact> Sub Inicio_sem_chave_abre_a_licenca_que_avisa_e_ao_sair_fecha_o_programa()
@@ -105,7 +106,7 @@ Public Class MimeTecTestes
         Assert.True(cli.Visible)
         cli.TextBox2.Text = "123"
         cli.ComboBox1.SelectedIndex = 1
-        cli.Button1.PerformClick()
+        Assert.Equal("", Caixas(DialogResult.OK, AddressOf cli.Button1.PerformClick))
         Assert.Equal("7$maria$Biblioteca$ND", Le("HP1-7.fah").Trim())
         Assert.True(cli.IsDisposed)
     End Sub

@@ -40,9 +40,12 @@ Public Class Servidor
     End Function
 
     Private Sub Atender()
-        Do
-            ThreadPool.QueueUserWorkItem(AddressOf Responder, escuta.AcceptTcpClient())
-        Loop
+        Try
+            Do
+                ThreadPool.QueueUserWorkItem(AddressOf Responder, escuta.AcceptTcpClient())
+            Loop
+        Catch ex As ObjectDisposedException ' the listener was closed, as at the program's end
+        End Try
     End Sub
 
     ' One request a connection: "GET http://host/pasta/pagina?x=y HTTP/1.0", headers, blank line.
