@@ -5,7 +5,8 @@ Imports Microsoft.Win32
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' The programs' folder is the tests' bin: each test starts it without keys, lists, control files
-' or jobs, with an empty log\ (as the services' start leaves it), with the panel stand-in as the proxy (a fresh print log) and an empty spool.
+' or jobs, with an empty log\ (as the services' start leaves it), an empty spool, and the panel
+' stand-in as the proxy with a fresh print log.
 Public MustInherit Class Ambiente
     Public Shared ReadOnly Pasta As String = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c) & "/"
     Public Shared ReadOnly Porta As Integer = New Painel.Servidor(Pasta & "painel.txt", Pasta & "painel").Iniciar(0)
