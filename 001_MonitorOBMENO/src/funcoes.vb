@@ -17,18 +17,17 @@ Module funcoes
         Return AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
     End Function
     Public Sub logerro(ByVal titulo As String, ByVal msg As String, ByVal evento As Boolean)
-        Dim filname As String = "" & Date.Now.Day & "-" & Date.Now.Month & "-" & Date.Now.Year & ".txt"
-        Dim [cdate] As String = "" & Date.Now.Date & " - " & Date.Now.Hour & ":" & Date.Now.Minute & ""
         Directory.CreateDirectory(diratual() & "log") 'registro escreve antes de OnStart criar a pasta
-        Dim sw As StreamWriter = New StreamWriter(diratual() & "log\" & filname, True)
-        sw.WriteLine([cdate] & " - " & titulo & " - " & msg)
-        sw.Close()
+        escrevelog("", titulo, msg)
         If evento Then EventLog.WriteEntry("VELTAREN", titulo & " - " & msg, EventLogEntryType.Error)
     End Sub
     Public Sub logimpressao(ByVal titulo As String, ByVal msg As String)
+        escrevelog("Imp-", titulo, msg)
+    End Sub
+    Private Sub escrevelog(ByVal prefixo As String, ByVal titulo As String, ByVal msg As String)
         Dim filname As String = "" & Date.Now.Day & "-" & Date.Now.Month & "-" & Date.Now.Year & ".txt"
         Dim [cdate] As String = "" & Date.Now.Date & " - " & Date.Now.Hour & ":" & Date.Now.Minute & ""
-        Dim sw As StreamWriter = New StreamWriter(diratual() & "log\Imp-" & filname, True)
+        Dim sw As StreamWriter = New StreamWriter(diratual() & "log\" & prefixo & filname, True)
         sw.WriteLine([cdate] & " - " & titulo & " - " & msg)
         sw.Close()
     End Sub

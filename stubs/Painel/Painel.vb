@@ -16,6 +16,7 @@ Imports System.Threading
 
 Public Class Servidor
     Private ReadOnly pasta As String
+    Private ReadOnly impressoes As String ' the prints that log.php records, one a line
     Private ReadOnly clientes As New Dictionary(Of String, String)
     Private ReadOnly usuarios As New Dictionary(Of String, String()) ' "cliente;usuario": senha, limite
     Private ReadOnly trava As New Object
@@ -23,6 +24,7 @@ Public Class Servidor
 
     Public Sub New(ByVal dados As String, ByVal pasta As String)
         Me.pasta = pasta
+        impressoes = Path.Combine(pasta, "impressoes.txt")
         For Each linha In File.ReadAllLines(dados)
             Dim c = linha.Split(";"c)
             If c(0) = "cliente" Then clientes(c(1)) = c(2).Replace(",", "<br>")
@@ -88,7 +90,7 @@ Public Class Servidor
             Case "log.php"
                 Dim campos = {"pag", "cli", "obs", "titulo", "usuario", "maq", "id", "para"}
                 SyncLock trava
-                    File.AppendAllText(Path.Combine(pasta, "impressoes.txt"), String.Join(vbTab, campos.Select(Function(c) If(q.ContainsKey(c), q(c).Replace(vbTab, " ").Replace(vbCr, "").Replace(vbLf, ""), ""))) & vbLf)
+                    File.AppendAllText(impressoes, String.Join(vbTab, campos.Select(Function(c) If(q.ContainsKey(c), q(c).Replace(vbTab, " ").Replace(vbCr, "").Replace(vbLf, ""), ""))) & vbLf)
                 End SyncLock
                 Return Texto("OK")
             Case "update.php"
@@ -112,8 +114,8 @@ Public Class Servidor
         If limite = 0 Then Return "0"
         Dim usadas = 0
         SyncLock trava
-            If File.Exists(Path.Combine(pasta, "impressoes.txt")) Then
-                For Each linha In File.ReadAllLines(Path.Combine(pasta, "impressoes.txt"))
+            If File.Exists(impressoes) Then
+                For Each linha In File.ReadAllLines(impressoes)
                     Dim c = linha.Split(CChar(vbTab))
                     If c(1) = q("cli") And c(4) = q("user") Then usadas += CInt(c(0))
                 Next
