@@ -92,6 +92,14 @@ Public MustInherit Class Ambiente
                       End Function)
     End Function
 
+    ' Writes nome (in the programs' folder) as an assembly whose file version is versao.
+    Shared Sub Versao(nome As String, versao As String)
+        Dim montagem = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("V" & versao) With {.Version = New Version(versao)}, Emit.AssemblyBuilderAccess.Save, Path.GetDirectoryName(Pasta & nome))
+        montagem.DefineDynamicModule("V" & versao, Path.GetFileName(nome))
+        montagem.DefineVersionInfoResource()
+        montagem.Save(Path.GetFileName(nome))
+    End Sub
+
     ' Windows keys that Mono's registry lacks on a new machine.
     Shared Function Chave(nome As String) As RegistryKey
         Return Registry.LocalMachine.CreateSubKey(nome)

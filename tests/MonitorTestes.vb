@@ -1,3 +1,4 @@
+Imports System.Net
 Imports Monitor_OBMENO
 
 ' 001: the "MimeTec" service, through its own code on the spooler and panel stand-ins.
@@ -73,6 +74,29 @@ Public Class MonitorTestes
         File.Delete(Pasta & "spool/HP1/1.job")
         servico.monitor()
         Assert.Empty(Directory.GetFiles(Pasta, "*.fah"))
+    End Sub
+
+    <Fact> Sub Monitor_nao_comeca_outro_ciclo_enquanto_um_espera_o_painel()
+        Dim painel As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        painel.Start()
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & CType(painel.LocalEndpoint, IPEndPoint).Port)
+        Imprime("HP1", 1, "maria")
+        servico.monitor()
+        Grava("HP1-1.fah", "1$maria$ND$ND")
+        Dim ciclo = Task.Run(AddressOf servico.monitor) ' reports the job, and waits for the answer
+        Assert.True(Espera(Function() painel.Pending()))
+        Using conexao = painel.AcceptTcpClient(), fluxo = conexao.GetStream()
+            servico.monitor() ' the timer's next tick
+            Assert.Equal("pausado", Estado("HP1", 1))
+            Dim leitor As New StreamReader(fluxo)
+            Do While leitor.ReadLine() <> ""
+            Loop
+            Dim resposta = Text.Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & vbCrLf & "OK")
+            fluxo.Write(resposta, 0, resposta.Length)
+        End Using
+        Assert.True(ciclo.Wait(15000))
+        Assert.Equal("imprimindo", Estado("HP1", 1))
+        painel.Stop()
     End Sub
 
     <Fact> Sub Monitor_com_fila_inexistente_recarrega_a_lista()

@@ -30,9 +30,15 @@ Public Class UpdateMonitorTestes
     End Sub
 
     <Fact> Sub Atualizacao_baixa_o_MimeTec_mais_novo_e_avisa_sem_versao_do_monitor()
-        File.Copy(Pasta & "Testes.dll", Pasta & "painel/MimeTec.zip")
         File.Copy(Pasta & "MimeTec.exe", Pasta & "MimeTec.bak", True)
         Try
+            File.Delete(Pasta & "MimeTec.exe") ' the copy that the tests loaded stays whole
+            Versao("MimeTec.exe", "10.0.0.0")
+            Versao("painel/MimeTec.zip", "9.0.0.0")
+            servico.verificagui()
+            Assert.Equal("10.0.0.0", FileVersionInfo.GetVersionInfo(Pasta & "MimeTec.exe").FileVersion)
+            File.Copy(Pasta & "MimeTec.bak", Pasta & "MimeTec.exe", True)
+            File.Copy(Pasta & "Testes.dll", Pasta & "painel/MimeTec.zip", True)
             servico.verificaupdates()
             Assert.True(Baixado("MimeTec.exe", "MimeTec.zip"))
             Assert.Contains("Update - Não foi possível verificar atualizações!", Log("U"))

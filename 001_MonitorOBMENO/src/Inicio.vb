@@ -18,6 +18,7 @@ Public Class Inicio
     Private sismonitor As New System.Timers.Timer
     Private updupd As New System.Timers.Timer
     Private sismonsc As New System.Timers.Timer
+    Private emciclo As New Object 'um ciclo de monitor ou cotasemsenha por vez
 
 
 #Region "comportamento basico"
@@ -102,7 +103,7 @@ Public Class Inicio
             If Not baixa Then
                 Dim nversao = GetPage("http://www.printsrv.example/mimetec/update.php?tipo=monupdate")
                 If nversao <> "ERRO" Then
-                    If nversao > versao Then
+                    If New Version(nversao) > New Version(versao) Then
 
                         If paraservico() Then
                             baixa = True
@@ -125,11 +126,11 @@ Public Class Inicio
                 Dim uri As New System.Uri("http://www.printsrv.example/mimetec/UpdateMonitor.zip")
                 Dim WC As New System.Net.WebClient
 
-                WC.DownloadFileAsync(uri, diratual() & "UpdateMonitor.exe")
                 AddHandler WC.DownloadFileCompleted, AddressOf iniciaservico
+                WC.DownloadFileAsync(uri, diratual() & "UpdateMonitor.exe")
             End If
         Catch ex As Exception
-
+            logerro("Update", ex.Message, False)
         End Try
     End Sub
     Public Sub permissao()
@@ -320,7 +321,7 @@ Public Class Inicio
 
     End Sub
     Public Sub monitor()
-
+        If Not System.Threading.Monitor.TryEnter(emciclo) Then Exit Sub
         Try
 
             Dim impresoras_arr As String()
@@ -405,7 +406,7 @@ Public Class Inicio
                                     File.Create(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah").Close()
                                     Dim tenta As Integer = 0
                                     Do While True
-                                        Dim zap As String = ipglobal + "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & tmpimp(3) & "&titulo=" & Impressao.Name & "&usuario=" & tmpimp(1) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=" & tmpimp(2)
+                                        Dim zap As String = ipglobal + "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Uri.EscapeDataString(tmpimp(3)) & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(tmpimp(1)) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=" & Uri.EscapeDataString(tmpimp(2))
                                         Dim pags As String = GetPage(zap)
                                         pags = Replace(pags, " ", "")
                                         If pags = "OK" Then
@@ -446,18 +447,20 @@ Public Class Inicio
             impressorasmonitor = "ND"
 
             fahzim(True)
+        Finally
+            System.Threading.Monitor.Exit(emciclo)
         End Try
 
     End Sub
     Public Sub cotasemsenha()
-
+        If Not System.Threading.Monitor.TryEnter(emciclo) Then Exit Sub
         Try
 
             Dim impresoras_arr As String()
             Dim printServer As New LocalPrintServer()
             If impressorasmonitor = "ND" Or impressorasmonitor = "" Then
                 logerro("Monitor", "Sem impressoras a serem monitoradas!", True)
-                sismonitor.Enabled = False
+                sismonsc.Enabled = False
                 sisfecha.Enabled = True
                 Exit Sub
             End If
@@ -479,7 +482,7 @@ Public Class Inicio
                                     If Not Impressao.IsPrinting Then
                                         If tipocota = 1 Then
                                             Dim cchk2 As String
-                                            cchk2 = GetPage(ipglobal + "uspw.php?cli=" + nomecliente + "&user=" + Impressao.Submitter)
+                                            cchk2 = GetPage(ipglobal + "uspw.php?cli=" + nomecliente + "&user=" + Uri.EscapeDataString(Impressao.Submitter))
                                             If (cchk2 = "") Or (cchk2 = "ERRO") Or (cchk2 = "ND") Or (cchk2 = " ND") Then
                                                 logimpressao("Impressão", "Erro de comunicação, ou usuário " & Impressao.Submitter & " ainda não está configurado!")
                                                 Impressao.Cancel()
@@ -488,7 +491,7 @@ Public Class Inicio
                                                     File.Create(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah").Close()
                                                     Impressao.Resume()
                                                     logimpressao("Impressão", "Impresso: " & Impressao.NumberOfPages & " Nome: " & Impressao.Name & " Por: " & Impressao.Submitter)
-                                                    GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Impressao.Name & "&usuario=" & Impressao.Submitter & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
+                                                    GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(Impressao.Submitter) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
                                                 Else
                                                     If cchk2 < 0 Then
                                                         logimpressao("Impressão", "Impressão cancelada por ter excedido a cota!")
@@ -498,7 +501,7 @@ Public Class Inicio
                                                         File.Create(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah").Close()
                                                         Impressao.Resume()
                                                         logimpressao("Impressão", "Impresso: " & Impressao.NumberOfPages & " Nome: " & Impressao.Name & " Por: " & Impressao.Submitter)
-                                                        GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Impressao.Name & "&usuario=" & Impressao.Submitter & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
+                                                        GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(Impressao.Submitter) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
                                                     End If
 
                                                 End If
@@ -507,7 +510,7 @@ Public Class Inicio
                                             File.Create(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah").Close()
                                             Impressao.Resume()
                                             logimpressao("Impressão", "Impresso: " & Impressao.NumberOfPages & " Nome: " & Impressao.Name & " Por: " & Impressao.Submitter)
-                                            GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Impressao.Name & "&usuario=" & Impressao.Submitter & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
+                                            GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(Impressao.Submitter) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
                                         End If
 
                                     End If
@@ -524,11 +527,12 @@ Public Class Inicio
 
         Catch ex As Exception
             logerro("Monitor:", ex.Message & " - Recarregando", False)
-            sismonitor.Enabled = False
+            sismonsc.Enabled = False
             impressorasmonitor = "ND"
             fahzim(True)
 
-
+        Finally
+            System.Threading.Monitor.Exit(emciclo)
         End Try
     End Sub
     Protected Overrides Sub OnStop()

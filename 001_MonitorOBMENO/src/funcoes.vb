@@ -66,6 +66,7 @@ Module funcoes
             Dim ServiceController As New ServiceController("OBMENOUpdateMonitor")
             If ServiceController.Status = ServiceControllerStatus.Running Then
                 ServiceController.Stop()
+                ServiceController.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
                 Return True
             End If
             Return True

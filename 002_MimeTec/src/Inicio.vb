@@ -181,7 +181,7 @@ Public Class Inicio
                                     If funcoes.siscota = True Then
 
 
-                                        Dim tot As String = funcoes.GetPage(funcoes.ipglobal & "uspw.php?cli=" & funcoes.nomecliente & "&user=" & job.Submitter)
+                                        Dim tot As String = funcoes.GetPage(funcoes.ipglobal & "uspw.php?cli=" & funcoes.nomecliente & "&user=" & Uri.EscapeDataString(job.Submitter))
                                         ' Empty or error replies cancel the job. No control file
                                         ' is written for it.
                                         If tot = "" Or tot = "ERRO" Or tot = "ND" Or tot = " ND" Then

@@ -22,7 +22,7 @@ Public Class formcli
             MsgBox("Faltou preencher o usuário e a senha!", MsgBoxStyle.Information, "Aviso:")
             Exit Sub
         End If
-        Dim resposta As String = funcoes.GetPage(funcoes.ipglobal & "uspw.php?cli=" & funcoes.nomecliente & "&user=" & TextBox1.Text & "&senha=" & TextBox2.Text)
+        Dim resposta As String = funcoes.GetPage(funcoes.ipglobal & "uspw.php?cli=" & funcoes.nomecliente & "&user=" & Uri.EscapeDataString(TextBox1.Text) & "&senha=" & Uri.EscapeDataString(TextBox2.Text))
         If resposta = "" Or resposta = "ERRO" Or resposta = "ND" Then
             MsgBox("Usuário ou senha incorretos!", MsgBoxStyle.Information, "Aviso:")
             Exit Sub

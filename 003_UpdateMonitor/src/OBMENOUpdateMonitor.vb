@@ -85,6 +85,7 @@ Public Class OBMENOUpdateMonitor
 			Dim ServiceController As New ServiceProcess.ServiceController("MimeTec")
 			If ServiceController.Status = ServiceProcess.ServiceControllerStatus.Running Then
 				ServiceController.Stop()
+				ServiceController.WaitForStatus(ServiceProcess.ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
 				Return True
 			End If
 			Return True
@@ -218,15 +219,15 @@ Public Class OBMENOUpdateMonitor
 		mver = GetPage("http://updates.example/mimetec/update.php?tipo=monbase")
 
 		If mver <> "ERRO" Then
-			If mver > tver Then
+			If New Version(mver) > New Version(tver) Then
 				If paraservico() = True Then
 					If File.Exists(diratual() & "Monitor-OBMENO.exe") Then
 						My.Computer.FileSystem.DeleteFile(diratual() & "Monitor-OBMENO.exe")
 					End If
 					Dim fileUrl As Uri = New Uri("http://updates.example/mimetec/Monitor-OBMENO.zip")
 					Dim oClient As New WebClient()
-					oClient.DownloadFileAsync(fileUrl, diratual() & "Monitor-OBMENO.exe")
 					AddHandler oClient.DownloadFileCompleted, AddressOf Me.iniciaservico
+					oClient.DownloadFileAsync(fileUrl, diratual() & "Monitor-OBMENO.exe")
 
 				End If
 
@@ -246,7 +247,7 @@ Public Class OBMENOUpdateMonitor
 
 		mver = GetPage("http://updates.example/mimetec/update.php?tipo=mongui")
 		If mver <> "ERRO" Then
-			If mver > tver Then
+			If New Version(mver) > New Version(tver) Then
 				Dim AllProcess() As Process = Process.GetProcessesByName("MimeTec")
 				Try
 					For Each MyProcess As Process In AllProcess
@@ -261,9 +262,10 @@ Public Class OBMENOUpdateMonitor
 					Thread.Sleep(1500)
 					Dim fileUrl As Uri = New Uri("http://updates.example/mimetec/MimeTec.zip")
 					Dim oClient As New WebClient()
-					oClient.DownloadFileAsync(fileUrl, diratual() & "MimeTec.exe")
 					AddHandler oClient.DownloadFileCompleted, AddressOf Me.iniciagui
+					oClient.DownloadFileAsync(fileUrl, diratual() & "MimeTec.exe")
 				Catch ex As Exception
+					logerro("Update", ex.Message)
 
 				End Try
 
