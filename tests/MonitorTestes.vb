@@ -27,7 +27,7 @@ Public Class MonitorTestes
     End Sub
 
     <Fact> Sub Inicio_registra_o_programa_limpa_controles_e_para_sem_chave()
-        Dim run = Chave("SOFTWARE\Microsoft\\Windows\\CurrentVersion\\Run") ' as registro names it
+        Dim run = Chave("SOFTWARE\Microsoft\Windows\CurrentVersion\Run") ' as registro names it
         run.DeleteValue("MimeTec", False)
         Grava("HP1-1.fah", "1$maria$ND$ND")
         servico.Inicia()

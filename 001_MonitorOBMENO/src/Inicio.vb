@@ -76,7 +76,7 @@ Public Class Inicio
             Dim subchave As RegistryKey
             Dim verifica As String
             chave = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
-            subchave = chave.OpenSubKey("Microsoft\\Windows\\CurrentVersion\\Run", True)
+            subchave = chave.OpenSubKey("Microsoft\Windows\CurrentVersion\Run", True)
             verifica = subchave.GetValue(EvtLogName)
 
             If verifica <> diratual() & "MimeTec.exe" Then
