@@ -16,7 +16,7 @@ Public Class Inicio
     Const EvtLogName As String = "MimeTec"
     Public sisfecha As New System.Timers.Timer
     Private sismonitor As New System.Timers.Timer
-    Private updupd As New System.Timers.Timer
+    Private updtimer As New System.Timers.Timer
     Private sismonsc As New System.Timers.Timer
     Private emciclo As New Object 'um ciclo de monitor ou cotasemsenha por vez
 
@@ -135,12 +135,11 @@ Public Class Inicio
     End Sub
     Public Sub permissao()
         Dim Permissoes As DirectorySecurity
-        Dim Arquivo, pt, en As String
+        Dim pt, en As String
 
-        Arquivo = diratual()
         pt = "Todos"
         en = "Everyone"
-        Dim dir As New DirectoryInfo(Arquivo)
+        Dim dir As New DirectoryInfo(diratual())
         Permissoes = New DirectorySecurity()
 
         Try
@@ -169,8 +168,7 @@ Public Class Inicio
 
 
         Try
-            Dim filesToDelete As String() = New String(-1) {}
-            filesToDelete = Directory.GetFiles(diratual(), "*.fah")
+            Dim filesToDelete As String() = Directory.GetFiles(diratual(), "*.fah")
             Dim d As Integer = 0
             Do While (d < filesToDelete.Length)
                 File.Delete(filesToDelete(d))
@@ -183,8 +181,8 @@ Public Class Inicio
 
         AddHandler sisfecha.Elapsed, AddressOf [Stop]
         sisfecha.Interval = 5000
-        AddHandler updupd.Elapsed, AddressOf verificaupdates
-        updupd.Interval = 14400000
+        AddHandler updtimer.Elapsed, AddressOf verificaupdates
+        updtimer.Interval = 14400000
         AddHandler sismonitor.Elapsed, AddressOf Me.monitor
         sismonitor.Interval = 100
         AddHandler sismonsc.Elapsed, AddressOf cotasemsenha
@@ -202,8 +200,7 @@ Public Class Inicio
         Try
             Dim chave As RegistryKey
             chave = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers", False)
-            Dim ss = chave.GetValue("DefaultSpoolDirectory")
-            spooler = ss
+            spooler = chave.GetValue("DefaultSpoolDirectory")
         Catch ex As Exception
             logerro("spooler", ex.Message, False)
         End Try
@@ -277,11 +274,10 @@ Public Class Inicio
 
 
             Try
-                Dim filesToDeleta As String() = New String(-1) {}
-                filesToDeleta = Directory.GetFiles(diratual(), "*.fah")
+                Dim filesToDelete As String() = Directory.GetFiles(diratual(), "*.fah")
                 Dim d As Integer = 0
-                Do While (d < filesToDeleta.Length)
-                    File.Delete(filesToDeleta(d))
+                Do While (d < filesToDelete.Length)
+                    File.Delete(filesToDelete(d))
                     d = (d + 1)
                 Loop
             Catch ex As IOException
@@ -296,7 +292,7 @@ Public Class Inicio
                     sismonsc.Enabled = True
                 End If
 
-                updupd.Enabled = True
+                updtimer.Enabled = True
             Else
 
                 If carregaimpressoras() = True Then
@@ -306,7 +302,7 @@ Public Class Inicio
                         sismonsc.Enabled = True
                     End If
 
-                    updupd.Enabled = True
+                    updtimer.Enabled = True
                 Else
                     logerro("Monitoramento", "Sem maquinas para monitorar!", True)
                     sisfecha.Enabled = True
@@ -333,7 +329,7 @@ Public Class Inicio
                 Exit Sub
             End If
             impresoras_arr = impressorasmonitor.Split("§")
-            Dim Quant_imp As String = impresoras_arr.Count
+            Dim Quant_imp As Integer = impresoras_arr.Count
             Dim Fila As String
             Dim quantidade As String = ""
 
@@ -364,8 +360,7 @@ Public Class Inicio
                 tmpnome = "ND"
 
                 Try
-                    Dim filesToDelete As String() = New String(-1) {}
-                    filesToDelete = Directory.GetFiles(diratual(), "*.fah")
+                    Dim filesToDelete As String() = Directory.GetFiles(diratual(), "*.fah")
                     Dim d As Integer = 0
                     Do While (d < filesToDelete.Length)
                         File.Delete(filesToDelete(d))
@@ -399,17 +394,16 @@ Public Class Inicio
                                 End Try
                             Else
 
-                                Dim arrimp As String = Line
-                                Dim tmpimp As String() = arrimp.Split("$")
+                                Dim tmpimp As String() = Line.Split("$")
                                 tmpnome = tmpimp(1)
                                 If Not File.Exists(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah") Then
                                     File.Create(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah").Close()
                                     Dim tenta As Integer = 0
                                     Do While True
-                                        Dim zap As String = ipglobal + "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Uri.EscapeDataString(tmpimp(3)) & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(tmpimp(1)) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=" & Uri.EscapeDataString(tmpimp(2))
-                                        Dim pags As String = GetPage(zap)
-                                        pags = Replace(pags, " ", "")
-                                        If pags = "OK" Then
+                                        Dim url As String = ipglobal + "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Uri.EscapeDataString(tmpimp(3)) & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(tmpimp(1)) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=" & Uri.EscapeDataString(tmpimp(2))
+                                        Dim resposta As String = GetPage(url)
+                                        resposta = Replace(resposta, " ", "")
+                                        If resposta = "OK" Then
                                             Impressao.Resume()
                                             Exit Do
                                         Else
@@ -481,19 +475,19 @@ Public Class Inicio
                                 If Not File.Exists(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah") Then
                                     If Not Impressao.IsPrinting Then
                                         If tipocota = 1 Then
-                                            Dim cchk2 As String
-                                            cchk2 = GetPage(ipglobal + "uspw.php?cli=" + nomecliente + "&user=" + Uri.EscapeDataString(Impressao.Submitter))
-                                            If (cchk2 = "") Or (cchk2 = "ERRO") Or (cchk2 = "ND") Or (cchk2 = " ND") Then
+                                            Dim cotarestante As String
+                                            cotarestante = GetPage(ipglobal + "uspw.php?cli=" + nomecliente + "&user=" + Uri.EscapeDataString(Impressao.Submitter))
+                                            If (cotarestante = "") Or (cotarestante = "ERRO") Or (cotarestante = "ND") Or (cotarestante = " ND") Then
                                                 logimpressao("Impressão", "Erro de comunicação, ou usuário " & Impressao.Submitter & " ainda não está configurado!")
                                                 Impressao.Cancel()
                                             Else
-                                                If cchk2 = 0 Then
+                                                If cotarestante = 0 Then
                                                     File.Create(diratual() & "F" & queue.Name & "-" & Impressao.JobIdentifier & ".fah").Close()
                                                     Impressao.Resume()
                                                     logimpressao("Impressão", "Impresso: " & Impressao.NumberOfPages & " Nome: " & Impressao.Name & " Por: " & Impressao.Submitter)
                                                     GetPage(ipglobal & "log.php?pag=" & Impressao.NumberOfPages & "&cli=" & nomecliente & "&obs=" & Impressao.JobIdentifier & "&titulo=" & Uri.EscapeDataString(Impressao.Name) & "&usuario=" & Uri.EscapeDataString(Impressao.Submitter) & "&maq=" & queue.FullName & "&id=" & Impressao.JobIdentifier & "&para=ND")
                                                 Else
-                                                    If cchk2 < 0 Then
+                                                    If cotarestante < 0 Then
                                                         logimpressao("Impressão", "Impressão cancelada por ter excedido a cota!")
                                                         Impressao.Cancel()
                                                     Else
