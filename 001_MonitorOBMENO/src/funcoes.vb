@@ -86,9 +86,9 @@ Module funcoes
     Function lermaquinasconfig() As Boolean 'Leitura da configuração das maquinas!
         Try
             Dim dados As String = ""
-            Dim dirchave As String = diratual() & "fahmqn.xml"
-            If File.Exists(dirchave) Then
-                Dim objReader As New System.IO.StreamReader(dirchave)
+            Dim dirmaquinas As String = diratual() & "fahmqn.xml"
+            If File.Exists(dirmaquinas) Then
+                Dim objReader As New System.IO.StreamReader(dirmaquinas)
                 dados = objReader.ReadToEnd
                 objReader.Close()
                 If dados = "" Or dados = "ERRO" Then

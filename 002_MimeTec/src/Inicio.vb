@@ -6,7 +6,7 @@ Imports System.IO
 Imports System.Printing
 Public Class Inicio
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Inicio_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' Directory names are case-insensitive on Windows, so "log" and "Log" refer to the
             ' same folder.
@@ -104,7 +104,7 @@ Public Class Inicio
         End If
     End Sub
 
-    Private Sub Form1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Click
+    Private Sub Inicio_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Click
         WindowState = FormWindowState.Minimized
         Me.Hide()
     End Sub
@@ -119,8 +119,6 @@ Public Class Inicio
 
 
             Dim servidor As LocalPrintServer = New LocalPrintServer() 'atribui o objeto servidor
-            Dim enviado As Boolean
-            Dim cli As String
 
             '----- verifica se existe impressoras na lista caso não coloca no log e sai 
 
@@ -133,20 +131,17 @@ Public Class Inicio
             End If
             '------------------------------------------------------
 
-            Dim server() = funcoes.impressorasmonitor.Split(CChar("§"))
+            Dim impressoras() = funcoes.impressorasmonitor.Split("§"c)
 
-
-            enviado = False
 
             ' impressorasmonitor holds queue names separated by "§". Each one is opened on the
             ' local print server.
-            For Each s As String In server 'inicia um ciclo com cada uma das maquinas de impressao.
-                cli = s
+            For Each impressora As String In impressoras 'inicia um ciclo com cada uma das maquinas de impressao.
 
-                '-------- Atribui o objeto CLI à impressora da fila na lista dos servidores 
-                Dim servidor_cli As PrintQueue = servidor.GetPrintQueue(cli)
+                '-------- Atribui o objeto fila à impressora da lista dos servidores 
+                Dim fila As PrintQueue = servidor.GetPrintQueue(impressora)
 
-                Dim jobs As PrintJobInfoCollection = servidor_cli.GetPrintJobInfoCollection() 'objeto com a lista de trabalhos na impressora atual da fila
+                Dim jobs As PrintJobInfoCollection = fila.GetPrintJobInfoCollection() 'objeto com a lista de trabalhos na impressora atual da fila
 
 
                 If jobs.Count <> 0 Then 'caso seja maior que zero, a fila tem trabalhos
@@ -157,14 +152,14 @@ Public Class Inicio
                         ' The control file name is the queue name, a dash, the job id and ".fah"
                         ' inside diratual, so job 12 on queue "HP1" maps to "HP1-12.fah". Its
                         ' existence marks the job as handled; each tick skips jobs that have one.
-                        Dim path = funcoes.diratual & servidor_cli.Name & "-" & job.JobIdentifier & ".fah"
+                        Dim path = funcoes.diratual & fila.Name & "-" & job.JobIdentifier & ".fah"
                         If Not File.Exists(path) Then 'caso o arquivo de controle não exista...
                             'aqui ele vai abrir o form de envio de usario e senha direto para o sistema.
                             If Not formcli.Visible Then
                                 If funcoes.sissenha = True Then
                                     formcli.Label4.Text = job.Name
                                     formcli.Label7.Text = CStr(job.NumberOfPages)
-                                    formcli.Label9.Text = servidor_cli.Name
+                                    formcli.Label9.Text = fila.Name
                                     formcli.Label15.Text = CStr(job.JobIdentifier)
                                     ' The submitter of the first prompted job fills usuario only
                                     ' while it is empty. Later jobs keep that value.
@@ -173,11 +168,10 @@ Public Class Inicio
                                     End If
                                     formcli.Show()
                                 Else
-                                    Dim patherro2 As String = funcoes.diratual() & servidor_cli.Name & "-" & job.JobIdentifier & ".fah"
                                     ' patherro is the "F"-prefixed variant of the control file
                                     ' name. It is only deleted here, on cancellation, never
                                     ' created.
-                                    Dim patherro As String = funcoes.diratual() & "F" & servidor_cli.Name & "-" & job.JobIdentifier & ".fah"
+                                    Dim patherro As String = funcoes.diratual() & "F" & fila.Name & "-" & job.JobIdentifier & ".fah"
                                     If funcoes.siscota = True Then
 
 
@@ -212,8 +206,8 @@ Public Class Inicio
                                                 ' Opens in append mode. The record format is
                                                 ' id$submitter$ND$ND, the same for every accepted
                                                 ' job.
-                                                Dim arquivo As New StreamWriter(patherro2, True)
-                                                arquivo.WriteLine(CStr(job.JobIdentifier) & "$" & job.Submitter & "$" & "ND" & "$" & "ND")
+                                                Dim arquivo As New StreamWriter(path, True)
+                                                arquivo.WriteLine(job.JobIdentifier & "$" & job.Submitter & "$" & "ND" & "$" & "ND")
                                                 arquivo.Close()
 
                                             ElseIf tot < 0 Then
@@ -237,15 +231,15 @@ Public Class Inicio
                                                 funcoes.logerro("Impressão", "Impressão enviada com sucesso! ID:" & job.JobIdentifier & vbNewLine & "Nome: " & job.Name & vbNewLine & "Por: " & job.Submitter)
                                                 NotifyIcon1.ShowBalloonTip(3000)
 
-                                                Dim arquivo As New StreamWriter(patherro2, True)
-                                                arquivo.WriteLine(CStr(job.JobIdentifier) & "$" & job.Submitter & "$" & "ND" & "$" & "ND")
+                                                Dim arquivo As New StreamWriter(path, True)
+                                                arquivo.WriteLine(job.JobIdentifier & "$" & job.Submitter & "$" & "ND" & "$" & "ND")
                                                 arquivo.Close()
                                             End If
                                         End If
 
                                     Else ' caso não tenha cota
-                                        Dim arquivo As New StreamWriter(patherro2, True)
-                                        arquivo.WriteLine(CStr(job.JobIdentifier) & "$" & job.Submitter & "$" & "ND" & "$" & "ND")
+                                        Dim arquivo As New StreamWriter(path, True)
+                                        arquivo.WriteLine(job.JobIdentifier & "$" & job.Submitter & "$" & "ND" & "$" & "ND")
                                         arquivo.Close()
                                         NotifyIcon1.BalloonTipTitle = "OBMENO SH Monitor"
                                         NotifyIcon1.BalloonTipText = "Impressão enviada com sucesso! ID:" & job.JobIdentifier & vbNewLine & "Nome: " & job.Name & vbNewLine & "Por: " & job.Submitter
@@ -303,7 +297,7 @@ Public Class Inicio
     ''' <summary>
     ''' This handler is bound to TextChanged, so it runs on every keystroke in the menu box.
     ''' </summary>
-    Private Sub ToolStripTextBox1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripTextBox1.TextChanged
+    Private Sub ToolStripTextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripTextBox1.TextChanged
         If ToolStripTextBox1.Text = "senha007" Then
             Me.Close()
         End If

@@ -70,9 +70,7 @@ Partial Module funcoes
     End Sub
     Function GetPage(ByVal pageUrl As String) As String
         Try
-            Dim nomechavelocal As String = "fah.txt"
-            Dim dirchave As String = diratual() & nomechavelocal
-            If File.Exists(dirchave) Then logerro("DEBUG", pageUrl)
+            If File.Exists(diratual() & "fah.txt") Then logerro("DEBUG", pageUrl)
             Dim myProxy As New System.Net.WebProxy(endproxy, True)
             If Not endproxy = "ND" Then
                 If userproxy = "ND" Or passproxy = "ND" Then
@@ -103,10 +101,9 @@ Partial Module funcoes
     Sub lerproxy()
         Try
             Dim dados As String = ""
-            Dim nomechavelocal As String = "proxy.ini"
-            Dim dirchave2 As String = diratual() & nomechavelocal
-            If File.Exists(dirchave2) Then
-                Dim objReader As New System.IO.StreamReader(dirchave2)
+            Dim dirproxy As String = diratual() & "proxy.ini"
+            If File.Exists(dirproxy) Then
+                Dim objReader As New System.IO.StreamReader(dirproxy)
                 dados = objReader.ReadToEnd
                 objReader.Close()
                 If dados = "" Or dados = "ERRO" Then Exit Sub
@@ -191,10 +188,9 @@ Partial Module funcoes
     Function lermaquinasconfig() As Boolean 'Leitura da configuração das maquinas!
         Try
             Dim dados As String = ""
-            Dim nomechavelocal As String = "fahmqn.xml"
-            Dim dirchave As String = diratual() & nomechavelocal
-            If File.Exists(dirchave) Then
-                Dim objReader As New System.IO.StreamReader(dirchave)
+            Dim dirmaquinas As String = diratual() & "fahmqn.xml"
+            If File.Exists(dirmaquinas) Then
+                Dim objReader As New System.IO.StreamReader(dirmaquinas)
                 dados = objReader.ReadToEnd
                 objReader.Close()
                 If dados = "" Or dados = "ERRO" Then
