@@ -67,13 +67,13 @@ Public Class OBMENOUpdateMonitor
 
 	Friend WithEvents EventLog1 As System.Diagnostics.EventLog
 	Sub logerro(titulo As String, msg As String)
-		Dim dir As String
+		Dim caminho As String
 		Dim datanome As String = DateTime.Now.Day & "-" & DateTime.Now.Month & "-" & DateTime.Now.Year & ".txt"
 		Dim dataevento As String = DateTime.Now.Date & " - " & DateTime.Now.Hour & ":" & DateTime.Now.Minute
 		Dim arquivoerro As StreamWriter
-		dir = diratual() & "log\U" + datanome
+		caminho = diratual() & "log\U" + datanome
 
-		arquivoerro = New System.IO.StreamWriter(dir, True)
+		arquivoerro = New System.IO.StreamWriter(caminho, True)
 		arquivoerro.WriteLine(dataevento & " - " & titulo & " - " & msg)
 		arquivoerro.Close()
 	End Sub
@@ -152,24 +152,23 @@ Public Class OBMENOUpdateMonitor
 	End Sub
 	Sub lerproxy()
 		Try
-			Dim arq, ss, sp As String
-			Dim frr As StreamReader
-			Dim sd() As String
-			ss = ""
-			sp = "proxy.ini"
-			arq = diratual() & sp
-			If File.Exists(arq) Then
-				frr = New StreamReader(arq)
-				ss = frr.ReadToEnd()
-				frr.Close()
-				If ss = "" Or ss = "ERRO" Then
+			Dim dirproxy, dados As String
+			Dim objReader As StreamReader
+			Dim vetor() As String
+			dados = ""
+			dirproxy = diratual() & "proxy.ini"
+			If File.Exists(dirproxy) Then
+				objReader = New StreamReader(dirproxy)
+				dados = objReader.ReadToEnd()
+				objReader.Close()
+				If dados = "" Or dados = "ERRO" Then
 					Exit Sub
 				End If
-				If ss <> "ND?ND?ND" Then
-					sd = ss.Split("?"c)
-					endproxy = sd(0)
-					userproxy = sd(1)
-					passproxy = sd(2)
+				If dados <> "ND?ND?ND" Then
+					vetor = dados.Split("?"c)
+					endproxy = vetor(0)
+					userproxy = vetor(1)
+					passproxy = vetor(2)
 				End If
 			End If
 		Catch ex As Exception
@@ -178,10 +177,7 @@ Public Class OBMENOUpdateMonitor
 	Function GetPage(pageUrl As String) As String
 
 		Try
-			Dim arq, arquivo As String
-			arquivo = "fah.txt"
-			arq = diratual() & arquivo
-			If File.Exists(arq) Then
+			If File.Exists(diratual() & "fah.txt") Then
 				logerro("DEBUG", pageUrl)
 			End If
 
@@ -209,17 +205,17 @@ Public Class OBMENOUpdateMonitor
 	End Function
 	Sub verificaupdates()
 		verificagui()
-		Dim tver, mver As String
+		Dim versao, nversao As String
 		If File.Exists(diratual() & "Monitor-OBMENO.exe") Then
-			tver = GetFileVersionInfo(diratual() & "Monitor-OBMENO.exe").ToString
+			versao = GetFileVersionInfo(diratual() & "Monitor-OBMENO.exe").ToString
 		Else
-			tver = "0.0.0.0"
+			versao = "0.0.0.0"
 		End If
 
-		mver = GetPage("http://updates.example/mimetec/update.php?tipo=monbase")
+		nversao = GetPage("http://updates.example/mimetec/update.php?tipo=monbase")
 
-		If mver <> "ERRO" Then
-			If New Version(mver) > New Version(tver) Then
+		If nversao <> "ERRO" Then
+			If New Version(nversao) > New Version(versao) Then
 				If paraservico() = True Then
 					If File.Exists(diratual() & "Monitor-OBMENO.exe") Then
 						My.Computer.FileSystem.DeleteFile(diratual() & "Monitor-OBMENO.exe")
@@ -238,16 +234,16 @@ Public Class OBMENOUpdateMonitor
 		End If
 	End Sub
 	Sub verificagui()
-		Dim tver, mver As String
+		Dim versao, nversao As String
 		If File.Exists(diratual() & "MimeTec.exe") Then
-			tver = GetFileVersionInfo(diratual() & "MimeTec.exe").ToString
+			versao = GetFileVersionInfo(diratual() & "MimeTec.exe").ToString
 		Else
-			tver = "0.0.0.0"
+			versao = "0.0.0.0"
 		End If
 
-		mver = GetPage("http://updates.example/mimetec/update.php?tipo=mongui")
-		If mver <> "ERRO" Then
-			If New Version(mver) > New Version(tver) Then
+		nversao = GetPage("http://updates.example/mimetec/update.php?tipo=mongui")
+		If nversao <> "ERRO" Then
+			If New Version(nversao) > New Version(versao) Then
 				Dim AllProcess() As Process = Process.GetProcessesByName("MimeTec")
 				Try
 					For Each MyProcess As Process In AllProcess
@@ -279,9 +275,9 @@ Public Class OBMENOUpdateMonitor
 			existe = True
 		Next
 		If existe = False Then
-			Dim sarq As String = diratual() & "MimeTec.exe"
-			If File.Exists(sarq) Then
-				Shell(diratual() & "MimeTec.exe", AppWinStyle.MinimizedFocus)
+			Dim caminho As String = diratual() & "MimeTec.exe"
+			If File.Exists(caminho) Then
+				Shell(caminho, AppWinStyle.MinimizedFocus)
 			End If
 
 		End If
